@@ -159,6 +159,7 @@ Partial Public Class SwAddin
         addinID = Cookie
         'Setup callbacks
         iSwApp.SetAddinCallbackInfo(0, Me, addinID)
+        iCmdMgr = iSwApp.GetCommandManager(Cookie)
         SwEventPtr = CType(iSwApp, SldWorks)
         openDocs = New Hashtable
         AttachEventHandlers()
@@ -219,6 +220,8 @@ Partial Public Class SwAddin
         If MTimeCheck.LicCheck(True) = False Then
             Return False
         End If
+
+        AddCommandMgr()
 
         ' Text before "@" is the item and text after it is the parent menu. "ReplaceModel" and
         ' "ReplaceModelEnable" are looked up by name on the callback object, so renaming those
@@ -282,6 +285,8 @@ Partial Public Class SwAddin
 
     Function DisconnectFromSW() As Boolean Implements SolidWorks.Interop.swpublished.SwAddin.DisconnectFromSW
 
+
+        RemoveCommandMgr()
 
         iSwApp.RemoveMenu(CType(swDocumentTypes_e.swDocDRAWING, Integer), "図面構成部品置き換え@ﾕｰﾃｨﾘﾃｨ", "")
 

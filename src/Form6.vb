@@ -14,9 +14,10 @@ Public Class Form6
     Declare Auto Function GetPrivateProfileString Lib "KERNEL32.DLL" (ByVal lpAppName As String, ByVal lpKeyName As String, ByVal lpDefault As String, ByVal lpReturnedString As System.Text.StringBuilder, ByVal nSize As Integer, ByVal lpFileName As String) As Integer
     ''' <summary>
     ''' Declared without Auto, so this uses the ANSI entry point and strings go through the system
-    ''' code page, unlike the reads.
+    ''' code page, unlike the reads. A null lpString deletes the key: LPStr passes it on as null,
+    ''' where Mono fails on Visual Basic's by-reference strings.
     ''' </summary>
-    Declare Function WritePrivateProfileString Lib "KERNEL32.DLL" (ByVal lpAppName As String, ByVal lpKeyName As String, ByVal lpString As String, ByVal lpFileName As String) As Integer
+    Declare Function WritePrivateProfileString Lib "KERNEL32.DLL" (ByVal lpAppName As String, ByVal lpKeyName As String, <MarshalAs(UnmanagedType.LPStr)> ByVal lpString As String, ByVal lpFileName As String) As Integer
     Declare Auto Function GetPrivateProfileInt Lib "KERNEL32.DLL" (ByVal lpAppName As String, ByVal lpKeyName As String, ByVal nDefault As Integer, ByVal lpFileName As String) As Integer
     Declare Auto Function GetPrivateProfileSection Lib "KERNEL32.DLL" (ByVal appName As String, ByVal returnedString As String, ByVal bufferSize As Integer, ByVal fileName As String) As Integer
 
@@ -132,6 +133,9 @@ Public Class Form6
 
         '--------- DataGridViewの項目作成
         Try
+            ' Mono makes the BindingContext on its first use, and then rebinds the grid, which ends the
+            ' edit just begun and moves the current cell: so it is made here, before the grid has rows.
+            Me.BindingContext = New BindingContext()
             With DataGridView1
                 .Columns.Clear()
                 .Columns.Add("Name", "構成部品名")

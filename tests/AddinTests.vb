@@ -77,10 +77,12 @@ Public Class AddinTests
     End Sub
 
     <Fact>
-    Sub DisconnectDetachesEveryDocumentAndTheEvents()
+    Sub DisconnectTakesDownTheCommandGroupAndDetachesEveryDocumentAndTheEvents()
         Connect(addin, app)
+        addin.AddCommandMgr()
         Open(app, "Top.slddrw")
         Assert.True(addin.DisconnectFromSW())
+        Assert.Empty(app.Frame.GetSubMenus(swDocumentTypes_e.swDocNONE, "NorraVik"))
         Assert.Empty(addin.OpenDocumentsTable)
         Open(app, "Plate.sldprt")
         Assert.Empty(addin.OpenDocumentsTable)

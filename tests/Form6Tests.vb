@@ -1,5 +1,3 @@
-Imports System.Reflection
-
 ''' <summary>
 ''' The replace dialog as ReplaceModel opens it once the licence is had: SolidWorks running once,
 ''' Ckit.swApplication the stand-in application with the sample drawing open and active.

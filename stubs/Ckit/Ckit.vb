@@ -1,7 +1,6 @@
 ' Stand-in for the maker's licence kit (Ckit, MTimeCheck) and its licence server, which can't be
 ' had here. It stands for a server that always refuses: no key, setting, date or argument makes
 ' a licence check pass.
-Imports System.Windows.Forms
 
 Public Module Ckit
     ' The application object the add-in hands over at connect.

@@ -1,7 +1,6 @@
 ' Stand-in for the SolidWorks documents, views and components (SolidWorks.Interop.sldworks),
 ' read from the plain-text model files described in the README. Selections and replacements are
 ' kept in memory; nothing is drawn or saved.
-Imports System.IO
 Imports SolidWorks.Interop.swconst
 
 Namespace SolidWorks.Interop.sldworks

@@ -2,8 +2,6 @@
 ' can't be had and is not rebuilt. It loads the plain-text model files described in the README,
 ' keeps the loaded documents, their windows and the menus, and draws nothing. Visual Basic can't
 ' declare events whose delegates return a value, so the events here are Subs.
-Imports System.IO
-Imports System.Windows.Forms
 Imports SolidWorks.Interop.swconst
 
 Namespace SolidWorks.Interop.sldworks

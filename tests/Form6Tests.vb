@@ -204,33 +204,22 @@ Public Class Form6Tests
     End Sub
 
     <Fact>
-    Sub ApplyReplacesTheComponentInItsAssemblyAndLogsTheResult()
+    Sub ApplyReplacesTheComponentInItsAssemblyOnlyAfterYesAndLogsTheResult()
         Dim drawing As ModelDoc2 = app.ActiveDoc
+        Dim afterNo As String = Nothing, afterYes As String = Nothing
         Dim names() As String = Nothing
-        Dim log As String = Logged(Sub() Dialog(Sub(f)
-                                                    Browse(f, 4, "Plate.sldprt")
-                                                    f.Left = 70
-                                                    f.Button2.PerformClick()
-                                                    names = Column(f, 0)
-                                                End Sub, DialogResult.Yes))
-        Assert.Same(drawing, app.ActiveDoc)
+        Dialog(Sub(f)
+                   Browse(f, 4, "Plate.sldprt")
+                   f.Left = 70
+                   afterNo = Logged(Sub() f.Button2.PerformClick()) & Form6.GetPrivateProfileInt("ReplaceModel", "Left", 0, ini)
+                   afterYes = Logged(Sub() f.Button2.PerformClick())
+                   names = Column(f, 0)
+               End Sub, DialogResult.No, DialogResult.Yes)
+        Assert.Equal("50", afterNo)
         Assert.Equal("         Plate.sldprt", names(4))
-        Assert.Contains("[ A F T E R ]                 Plate.sldprt        Default        " & Path.Combine(Samples, "Plate.sldprt"), log)
+        Assert.Same(drawing, app.ActiveDoc)
+        Assert.Contains("[ A F T E R ]                 Plate.sldprt        Default        " & Path.Combine(Samples, "Plate.sldprt"), afterYes)
         Assert.Equal(70, Form6.GetPrivateProfileInt("ReplaceModel", "Left", 0, ini))
-    End Sub
-
-    <Fact>
-    Sub ApplyAnsweredNoChangesNothing()
-        Dim names() As String = Nothing
-        Dim log As String = Logged(Sub() Dialog(Sub(f)
-                                                    Browse(f, 1, "Plate.sldprt")
-                                                    f.Left = 70
-                                                    f.Button2.PerformClick()
-                                                    names = Column(f, 0)
-                                                End Sub, DialogResult.No))
-        Assert.Equal("   Bolt.sldprt", names(1))
-        Assert.DoesNotContain("A F T E R", log)
-        Assert.Equal(50, Form6.GetPrivateProfileInt("ReplaceModel", "Left", 0, ini))
     End Sub
 
     <Fact>

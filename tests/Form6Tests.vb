@@ -46,8 +46,7 @@ Public Class Form6Tests
         File.WriteAllText(Path.Combine(folder, "SubB.sldasm"), "component" & vbTab & "Bolt-1" & vbTab & "Bolt.sldprt" & vbTab & "Default" & vbLf & "component" & vbTab & "Bolt-2" & vbTab & "Bolt.sldprt" & vbTab & "Default")
         File.WriteAllText(Path.Combine(folder, "Bolt.sldprt"), "configuration" & vbTab & "Default")
         File.WriteAllText(Path.Combine(folder, "Pin.sldprt"), "configuration" & vbTab & "Default" & vbLf & "configuration" & vbTab & "Long")
-        Dim errors, warnings As Integer
-        app.OpenDoc6(Path.Combine(folder, "Own.slddrw"), 0, 0, "", errors, warnings)
+        Open(app, Path.Combine(folder, "Own.slddrw"))
         Return Path.Combine(folder, "Pin.sldprt")
     End Function
 

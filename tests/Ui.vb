@@ -30,6 +30,7 @@ Module Ui
         Return seen
     End Function
 
+    ' Opens a sample by name, or any model file by its full path.
     Function Open(ByVal app As SldWorks, ByVal name As String) As ModelDoc2
         Dim errors, warnings As Integer
         Return app.OpenDoc6(Path.Combine(Samples, name), 0, 0, "", errors, warnings)

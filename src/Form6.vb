@@ -89,7 +89,7 @@ Public Class Form6
 
             '----------InstanceCommand---------
             retInt = 0
-            GetPrivateProfileString("ReplaceModel", "Instance", "true", bufRead, bufRead.Capacity, iniFile)
+            GetPrivateProfileString("ReplaceModel", "Instance", "True", bufRead, bufRead.Capacity, iniFile)
             CheckBox1.Checked = TF(bufRead.ToString)
             bufRead = Nothing
 
@@ -289,7 +289,7 @@ Public Class Form6
             Label2.Text = swModel.GetTitle
 
         Catch ex As Exception
-
+            MessageBox.Show("図面の構成部品を取得できませんでした。", "図面構成部品置き換え", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
 
         LogWrite(LogFile, "==========================================")
@@ -374,6 +374,8 @@ Public Class Form6
 
                 For Each vChild As Object In vChildComp
                     swChildComp = DirectCast(vChild, DrawingComponent)      '※型変換しないと.Nameを含め殆どのプロパティとメソッドが使用不可
+                    ' A suppressed child has no component and gets no row.
+                    If swChildComp.Component Is Nothing Then Continue For
 
                     DataGridView1.Rows.Add(StrSpc & (System.IO.Path.GetFileName(swChildComp.Component.GetPathName)), _
                                            swChildComp.Component.ReferencedConfiguration, _
@@ -480,6 +482,7 @@ Public Class Form6
 
             Call subSetInfoSameInstance(strOpenFileName, ReplaceFilName)
 
+            ReplacePath = strOpenFileName
             WritePrivateProfileString("ReplaceModel", "ReplacePath", strOpenFileName, iniFile)
 
             LogWrite(LogFile, "[R E P L A C E]        置換先 ⇒    " & System.IO.Path.GetFileName(strOpenFileName) & vbTab & ReplaceFilName & vbTab & strOpenFileName)
@@ -491,12 +494,13 @@ Public Class Form6
             Dim RepConfName As String = CType(DataGridView1.Item(4, dgvRowindex).Value, String)
 
             ' The file name is compared case-insensitively and without its folder. A rejection
-            ' blanks this row and its same-instance rows and drops the index list.
+            ' blanks this row, its marker and its same-instance rows and drops the index list.
             If UCase(OrgPathNameExt) = UCase(RepPathNameExt) AndAlso OrgConfName = RepConfName Then
                 MessageBox.Show("置換前と置換後の部品名及びｺﾝﾌｨｷﾞｭﾚｰｼｮﾝ名は" & vbCrLf & "同名の為、置換が出来ません。", "置換エラー", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 DataGridView1.Item(3, dgvRowindex).Value = ""                               '行全体を排斥処理として、初期化
 
                 DataGridView1.Item(4, dgvRowindex).Value = ""
+                DataGridView1.Item(6, dgvRowindex).Value = ""
 
                 If Not gRowidx_SameInstance Is Nothing Then
                     Dim Intxr As Integer
@@ -653,9 +657,10 @@ Public Class Form6
             swApp.CloseDoc(System.IO.Path.GetFileName(AssyPathName))
         End Try
 
-        ' This also runs after an exception in the replace and rebuilds whatever document is
-        ' active at that point.
+        ' This also runs after an exception in the replace: it tells the user that the replace
+        ' failed and rebuilds whatever document is active at that point.
         If InstanceBool1 = False Then                   '置換処理幾何要素の最終再建(保存はしない)
+            MessageBox.Show("構成部品の置換に失敗しました。", "置換エラー", MessageBoxButtons.OK, MessageBoxIcon.Error)
             swModel = swApp.ActiveDoc
             swModel.EditRebuild3()
             swModel.GraphicsRedraw2()

@@ -162,7 +162,6 @@ Partial Public Class SwAddin
         iCmdMgr = iSwApp.GetCommandManager(Cookie)
         SwEventPtr = CType(iSwApp, SldWorks)
         openDocs = New Hashtable
-        AttachEventHandlers()
 
 
         Dim swVer As String
@@ -189,6 +188,7 @@ Partial Public Class SwAddin
                 ' refused without a second message. A time in the future gives a negative
                 ' difference and does not suppress the message.
                 If ((((dtmp - dtval)).TotalSeconds >= 0.5) And ((dtmp - dtval).TotalSeconds <= 30)) Then
+                    myRegKey.Close()
                     Return False
                 End If
             End If
@@ -206,11 +206,13 @@ Partial Public Class SwAddin
                 ' The timestamp is written only after the blocking message box closes, so the
                 ' 30-second window starts when the user dismisses it.
                 myRegKey.SetValue("99", Format(My.Computer.Clock.LocalTime, "yyyy'/'MM'/'dd HH':'mm':'ss"))
+                myRegKey.Close()
             Else
                 Dim OpKey As RegistryKey
 
                 OpKey = Registry.CurrentUser.CreateSubKey("Software\CKIT\BTKIT0010100SWCK2010")
                 OpKey.SetValue("99", Format(My.Computer.Clock.LocalTime, "yyyy'/'MM'/'dd HH':'mm':'ss"))
+                OpKey.Close()
 
             End If
             Return False
@@ -221,6 +223,7 @@ Partial Public Class SwAddin
             Return False
         End If
 
+        AttachEventHandlers()
         AddCommandMgr()
 
         ' Text before "@" is the item and text after it is the parent menu. "ReplaceModel" and
@@ -279,6 +282,7 @@ Partial Public Class SwAddin
                 End If
             End If
         End If
+        myRegKey1.Close()
 
         Return True
     End Function
@@ -297,15 +301,16 @@ Partial Public Class SwAddin
 
             myRegKey2 = Registry.CurrentUser.OpenSubKey("Software\CKIT\BTKIT0010100SWCK2010", True)
             ReadStr = myRegKey2.GetValue("06", "")
+            myRegKey2.Close()
             ' The kit DLL is checked again at unload. If it has appeared since startup, the
             ' ｺﾚｸｼｮﾝｷｯﾄ items are not removed here.
             If ReadStr <> "" AndAlso Dir(ReadStr & "\PririmexSWCKit.dll") <> "" Then
                 'スタンプコレクションキットがインストールされている場合
                 Ckit.g_AddinMenuSW = 0
-                Return True
+            Else
+                iSwApp.RemoveMenu(CType(swDocumentTypes_e.swDocNONE, Integer), "ライセンス返却@ｺﾚｸｼｮﾝｷｯﾄ", "")
+                iSwApp.RemoveMenu(CType(swDocumentTypes_e.swDocNONE, Integer), "残期間表示@ｺﾚｸｼｮﾝｷｯﾄ", "")
             End If
-            iSwApp.RemoveMenu(CType(swDocumentTypes_e.swDocNONE, Integer), "ライセンス返却@ｺﾚｸｼｮﾝｷｯﾄ", "")
-            iSwApp.RemoveMenu(CType(swDocumentTypes_e.swDocNONE, Integer), "残期間表示@ｺﾚｸｼｮﾝｷｯﾄ", "")
         End If
 
         DetachEventHandlers()
@@ -557,6 +562,7 @@ Partial Public Class SwAddin
         Dim iSwForm As Form6
         iSwForm = New Form6
         iSwForm.ShowDialog()
+        iSwForm.Dispose()
 
     End Sub
 

@@ -30,8 +30,12 @@ Public Class AddinTests
 
     <Fact>
     Sub UnsupportedRevisionIsRefusedWithOneMessageIn30Seconds()
-        Dim stamp As RegistryKey = Registry.CurrentUser.CreateSubKey("Software\CKIT\BTKIT0010100SWCK2010")
-        Dim secondsAgo As Action(Of Integer) = Sub(s) stamp.SetValue("99", Format(Now.AddSeconds(-s), "yyyy'/'MM'/'dd HH':'mm':'ss"))
+        ' Opened for each write: under Mono, the add-in's Close of the key ends every other open copy.
+        Dim secondsAgo As Action(Of Integer) = Sub(s)
+                                                   Using stamp As RegistryKey = Registry.CurrentUser.CreateSubKey("Software\CKIT\BTKIT0010100SWCK2010")
+                                                       stamp.SetValue("99", Format(Now.AddSeconds(-s), "yyyy'/'MM'/'dd HH':'mm':'ss"))
+                                                   End Using
+                                               End Sub
         Try
             Environment.SetEnvironmentVariable("SLDWORKS_REVISION", "33.0.0")
             secondsAgo(40)
@@ -67,6 +71,8 @@ Public Class AddinTests
     Sub OpenedDocumentsAreAttachedAndClosedOnesDetached()
         Open(app, "Plate.sldprt")
         Connect(addin, app)
+        ' What ConnectToSW goes on to do once the licence is had.
+        addin.AttachEventHandlers()
         Assert.Single(addin.OpenDocumentsTable)
         Open(app, "Top.slddrw")
         Assert.Equal(7, addin.OpenDocumentsTable.Count)
@@ -79,6 +85,7 @@ Public Class AddinTests
     <Fact>
     Sub DisconnectTakesDownTheCommandGroupAndDetachesEveryDocumentAndTheEvents()
         Connect(addin, app)
+        addin.AttachEventHandlers()
         addin.AddCommandMgr()
         Open(app, "Top.slddrw")
         Assert.True(addin.DisconnectFromSW())

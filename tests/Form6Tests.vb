@@ -78,6 +78,7 @@ Public Class Form6Tests
                                                                  names = Column(f, 0)
                                                                  shown = f.Label2.Text & " " & f.Left & "," & f.Top & " " & f.CheckBox1.Checked
                                                              End Sub)))
+        ' SubA's suppressed Bolt-1 gets no row, and Washer after it still does.
         Assert.Equal({"Top.sldasm", "   Bolt.sldprt", "   Bolt.sldprt", "   SubA.sldasm", "         Nut.sldprt", "         Washer.sldprt", "Plate.sldprt"}, names)
         Assert.Equal("Top.slddrw 120,50 False", shown)
         Assert.Contains("[B E F O R E]                 Nut.sldprt        Default        " & Path.Combine(Samples, "Nut.sldprt"), log)
@@ -219,6 +220,33 @@ Public Class Form6Tests
         Assert.Same(drawing, app.ActiveDoc)
         Assert.Contains("[ A F T E R ]                 Plate.sldprt        Default        " & Path.Combine(Samples, "Plate.sldprt"), afterYes)
         Assert.Equal(70, Form6.GetPrivateProfileInt("ReplaceModel", "Left", 0, ini))
+    End Sub
+
+    <Fact>
+    Sub ApplyAfterARefusedBrowseReplacesTheRowBrowsedNext()
+        Dim names() As String = Nothing
+        Dialog(Sub(f)
+                   Browse(f, 1, "Bolt.sldprt")
+                   Browse(f, 4, "Plate.sldprt")
+                   f.Button2.PerformClick()
+                   names = Column(f, 0)
+               End Sub, DialogResult.OK, DialogResult.Yes)
+        Assert.Equal("         Plate.sldprt", names(4))
+    End Sub
+
+    <Fact>
+    Sub ApplyTellsWhenTheReplaceFails()
+        Dim gone As String = Path.Combine(Path.GetTempPath(), "Gone.sldprt")
+        File.WriteAllText(gone, "configuration" & vbTab & "Default")
+        Dim names() As String = Nothing
+        Dim shown As List(Of String) = Dialog(Sub(f)
+                                                  Browse(f, 4, gone)
+                                                  File.Delete(gone)
+                                                  f.Button2.PerformClick()
+                                                  names = Column(f, 0)
+                                              End Sub, DialogResult.Yes)
+        Assert.Equal({"図面構成部品置換: ツールを開始してもよろしいですか?", "置換エラー: 構成部品の置換に失敗しました。"}, shown)
+        Assert.Equal("         Nut.sldprt", names(4))
     End Sub
 
     <Fact>

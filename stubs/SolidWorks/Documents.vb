@@ -108,7 +108,7 @@ Namespace SolidWorks.Interop.sldworks
 
         Friend Overrides Sub ReadLine(ByVal fields() As String, ByVal load As Func(Of String, ModelDoc2))
             If fields(0) = "component" Then
-                Components.Add(New Component2(fields(1), load(fields(2)), fields(3), fields(1) & "@" & BaseName))
+                Components.Add(New Component2(fields(1), load(fields(2)), fields(3), fields(1) & "@" & BaseName) With {.Suppressed = fields.Length > 4 AndAlso fields(4) = "suppressed"})
             Else
                 MyBase.ReadLine(fields, load)
             End If
@@ -312,21 +312,22 @@ Namespace SolidWorks.Interop.sldworks
             End Get
         End Property
 
-        ' The components of an assembly as it is now, named from the view's root down; Nothing
-        ' for a part.
+        ' The components of an assembly as it is now, named from the view's root down (a suppressed
+        ' one has no component); Nothing for a part.
         Public Function GetChildren() As Object
             Dim assembly As AssemblyDoc = TryCast(Component?.Doc, AssemblyDoc)
             If assembly Is Nothing Then Return Nothing
             Dim isRoot As Boolean = (Component.GetSelectByIDString() = "")
-            Return assembly.Components.Select(Function(c) New DrawingComponent(View, New Component2(
+            Return assembly.Components.Select(Function(c) New DrawingComponent(View, If(c.Suppressed, Nothing, New Component2(
                 If(isRoot, "", Component.Name2 & "/") & c.Name2, c.Doc, c.Configuration,
-                If(isRoot, "", Component.GetSelectByIDString() & "/") & c.GetSelectByIDString()))).ToArray()
+                If(isRoot, "", Component.GetSelectByIDString() & "/") & c.GetSelectByIDString())))).ToArray()
         End Function
     End Class
 
     Public Class Component2
         Friend Name, Configuration, SelectBy As String
         Friend Doc As ModelDoc2
+        Friend Suppressed As Boolean
 
         Friend Sub New(ByVal name As String, ByVal doc As ModelDoc2, ByVal configuration As String, ByVal selectBy As String)
             Me.Name = name

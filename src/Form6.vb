@@ -526,23 +526,23 @@ Public Class Form6
 #Region "置換実行"
     Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
 
-        Dim ReplaceName As String
-        Dim ConpType As String
-        Dim RepBoolean As Boolean
+        Dim RepConfName As String
+        Dim RepPathName As String
+        Dim SelBoolean As Boolean
         Dim cntAry As Integer
         Dim Ary() As String
         Dim AssyPathName As String
-        Dim ReplaceConPath As String
-        Dim ReplaceFilName As String
-        Dim InstanceBool1 As Boolean
+        Dim OrgConfName As String
+        Dim OrgPathName As String
+        Dim ReplaceBoolean As Boolean
         Dim Return_Value As Integer
         Dim SI As Integer
         Dim swAssy As AssemblyDoc
         Try
             '----------メニュー起動時の処理
-            Dim DilogResultYN As Integer = 0
-            DilogResultYN = CInt(MessageBox.Show("ツールを開始してもよろしいですか?", "図面構成部品置換", MessageBoxButtons.YesNo, MessageBoxIcon.Information, MessageBoxDefaultButton.Button2))
-            If DilogResultYN = DialogResult.No Then Exit Sub                            '意図的に置換処理を中止する場合
+            Dim DialogResultYN As Integer = 0
+            DialogResultYN = CInt(MessageBox.Show("ツールを開始してもよろしいですか?", "図面構成部品置換", MessageBoxButtons.YesNo, MessageBoxIcon.Information, MessageBoxDefaultButton.Button2))
+            If DialogResultYN = DialogResult.No Then Exit Sub                            '意図的に置換処理を中止する場合
 
         Catch ex As Exception
 
@@ -567,12 +567,12 @@ Public Class Form6
 
         End Try
 
-        ReplaceConPath = Nothing
-        ReplaceFilName = Nothing
-        ConpType = Nothing
-        ReplaceName = Nothing
-        RepBoolean = False
-        InstanceBool1 = False
+        OrgConfName = Nothing
+        OrgPathName = Nothing
+        RepPathName = Nothing
+        RepConfName = Nothing
+        SelBoolean = False
+        ReplaceBoolean = False
         AssyPathName = Nothing
         Ary = Nothing
         cntAry = 0
@@ -588,11 +588,11 @@ Public Class Form6
 
                     ' Columns read here: 1 original configuration, 2 original path, 3 replacement
                     ' path, 4 replacement configuration, 5 select-by string.
-                    ReplaceConPath = CType(DataGridView1.Item(1, rowidx).Value, String) '選択されたｺﾝﾌｨｷﾞｭﾚｰｼｮﾝ名を取得
-                    ReplaceFilName = CType(DataGridView1.Item(2, rowidx).Value, String)
+                    OrgConfName = CType(DataGridView1.Item(1, rowidx).Value, String) '選択されたｺﾝﾌｨｷﾞｭﾚｰｼｮﾝ名を取得
+                    OrgPathName = CType(DataGridView1.Item(2, rowidx).Value, String)
 
-                    ConpType = CType(DataGridView1.Item(3, rowidx).Value, String)
-                    ReplaceName = CType(DataGridView1.Item(4, rowidx).Value, String)
+                    RepPathName = CType(DataGridView1.Item(3, rowidx).Value, String)
+                    RepConfName = CType(DataGridView1.Item(4, rowidx).Value, String)
                     AryAssyStr = CType(DataGridView1.Item(5, rowidx).Value, String)
                     Exit For
                 End If
@@ -609,13 +609,13 @@ Public Class Form6
                 ' "Bolt-1@SubA" with C:\P\Bolt.sldprt gives C:\P\SubA.sldasm. With no "@" InStr is
                 ' 0 and the whole segment is kept.
                 AssyPathName = Mid(AssyPathName, InStr(AssyPathName, "@") + 1, Len(AssyPathName) - InStr(AssyPathName, "@"))
-                AssyPathName = Path.GetDirectoryName(ReplaceFilName) & "\" & AssyPathName & ".sldasm"
+                AssyPathName = Path.GetDirectoryName(OrgPathName) & "\" & AssyPathName & ".sldasm"
                 ' Only the last segment is kept. It is used below to select the component inside
                 ' the parent assembly document.
                 AryAssyStr = Ary(cntAry)
             Else
                 ' A single segment is cut at the last "@" (InStrRev) instead of the first.
-                AssyPathName = Path.GetDirectoryName(ReplaceFilName) & "\" & Mid(AryAssyStr, InStrRev(AryAssyStr, "@") + 1, Len(AryAssyStr) - InStrRev(AryAssyStr, "@")) & ".sldasm"
+                AssyPathName = Path.GetDirectoryName(OrgPathName) & "\" & Mid(AryAssyStr, InStrRev(AryAssyStr, "@") + 1, Len(AryAssyStr) - InStrRev(AryAssyStr, "@")) & ".sldasm"
             End If
 
             '----------上位アセンブリを開いて構成部品を置換
@@ -631,15 +631,15 @@ Public Class Form6
             swModel.ClearSelection()
             ' ReplaceComponents acts on the current selection, so this selection has to be made in
             ' the assembly just activated, right before the call.
-            RepBoolean = swModel.Extension.SelectByID2(AryAssyStr, "COMPONENT", 0, 0, 0, False, 0, Nothing, swSelectOption_e.swSelectOptionDefault)
+            SelBoolean = swModel.Extension.SelectByID2(AryAssyStr, "COMPONENT", 0, 0, 0, False, 0, Nothing, swSelectOption_e.swSelectOptionDefault)
             ' The third argument is the all-instances checkbox, so the replace in the assembly
             ' follows it too, not just the grid copies.
-            InstanceBool1 = swAssy.ReplaceComponents(ConpType, ReplaceName, CheckBox1.Checked, True)
+            ReplaceBoolean = swAssy.ReplaceComponents(RepPathName, RepConfName, CheckBox1.Checked, True)
 
             ' Closed right after the replace. No save call is made in this routine.
             swApp.CloseDoc(System.IO.Path.GetFileName(AssyPathName))
 
-            If InstanceBool1 = True Then
+            If ReplaceBoolean = True Then
                 Dim VwObj As Object = Nothing
 
                 ' DocName was taken from the drawing in Form6_Load, so this goes back to the
@@ -659,7 +659,7 @@ Public Class Form6
 
         ' This also runs after an exception in the replace: it tells the user that the replace
         ' failed and rebuilds whatever document is active at that point.
-        If InstanceBool1 = False Then                   '置換処理幾何要素の最終再建(保存はしない)
+        If ReplaceBoolean = False Then                  '置換処理幾何要素の最終再建(保存はしない)
             MessageBox.Show("構成部品の置換に失敗しました。", "置換エラー", MessageBoxButtons.OK, MessageBoxIcon.Error)
             swModel = swApp.ActiveDoc
             swModel.EditRebuild3()

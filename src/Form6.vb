@@ -196,7 +196,7 @@ Public Class Form6
 
         '--------- DataGridViewの項目に値作成
         Try
-            Dim RtnInt As Boolean
+            Dim RtnBool As Boolean
             Dim rowidx As Integer = 0
             Dim swModelDType As Integer = 0
             Dim swView_Active As SolidWorks.Interop.sldworks.View = Nothing
@@ -223,10 +223,10 @@ Public Class Form6
                 ' views reach the component walk.
                 Do While Not (swView Is Nothing)                                    'アクティブシート内のFirstView取得
                     'シートのアクティブ回復
-                    RtnInt = swDraw.ActivateView(swView.GetName2)
+                    RtnBool = swDraw.ActivateView(swView.GetName2)
                     ' Sheet names are not view names, so ActivateView fails for them and
                     ' ActivateSheet is tried.
-                    If RtnInt = False Then RtnInt = swDraw.ActivateSheet(swView.GetName2)
+                    If RtnBool = False Then RtnBool = swDraw.ActivateSheet(swView.GetName2)
                     swModel.ClearSelection()
 
                     strSelectBy = DrawType(swView.Type)
@@ -433,7 +433,7 @@ Public Class Form6
 
         Dim InitSelPath As String = Nothing
         Dim AssySpecPath As String = Nothing
-        Dim ReplaceFilName As String = Nothing
+        Dim ReplaceConfName As String = Nothing
         Dim FileNameExt As String = Nothing
         Dim strOpenFileName As String = Nothing
         Dim DgvTtlPath As String = ""
@@ -456,17 +456,17 @@ Public Class Form6
             Dim intFileType As Integer
 
             Filter = "部品 (*.prt;*.sldprt)|*.prt;*.sldprt|ｱｾﾝﾌﾞﾘ (*.asm;*.sldasm)|*.asm;*.sldasm|"
-            ReplaceFilName = ""
+            ReplaceConfName = ""
             FileNameExt = ""
             ' The fifth argument comes back holding the configuration chosen in the dialog. It is
             ' passed on below as the selected configuration.
-            strOpenFileName = swApp.GetOpenFileName("置換先参照", "", Filter, intFileType, ReplaceFilName, FileNameExt)
+            strOpenFileName = swApp.GetOpenFileName("置換先参照", "", Filter, intFileType, ReplaceConfName, FileNameExt)
 
             If strOpenFileName Is Nothing Or strOpenFileName = "" Then
                 Exit Sub
             End If
 
-            If fncSetDgvCmbValue(strOpenFileName, ReplaceFilName, dgvRowindex) = False Then
+            If fncSetDgvCmbValue(strOpenFileName, ReplaceConfName, dgvRowindex) = False Then
                 TextBox1.Text = DgvTtlPath
                 Exit Sub
             End If
@@ -480,12 +480,12 @@ Public Class Form6
             ' Marks the row Button2_Click will replace.
             DataGridView1.Item(6, dgvRowindex).Value = "1"                               '選択行のパスに記述した場合、SelectBy取得のセルに値=1を記述
 
-            Call subSetInfoSameInstance(strOpenFileName, ReplaceFilName)
+            Call subSetInfoSameInstance(strOpenFileName, ReplaceConfName)
 
             ReplacePath = strOpenFileName
             WritePrivateProfileString("ReplaceModel", "ReplacePath", strOpenFileName, iniFile)
 
-            LogWrite(LogFile, "[R E P L A C E]        置換先 ⇒    " & System.IO.Path.GetFileName(strOpenFileName) & vbTab & ReplaceFilName & vbTab & strOpenFileName)
+            LogWrite(LogFile, "[R E P L A C E]        置換先 ⇒    " & System.IO.Path.GetFileName(strOpenFileName) & vbTab & ReplaceConfName & vbTab & strOpenFileName)
 
             '----------置換先ﾊﾟｽの比較
             Dim OrgPathNameExt As String = System.IO.Path.GetFileName(CType(DataGridView1.Item(2, dgvRowindex).Value, String))
@@ -700,8 +700,8 @@ Public Class Form6
     Friend dgvColumnIndex As Integer
     Friend dgvRowindex As Integer
     Private Sub DataGridView1_CellClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles DataGridView1.CellClick
-        Dim strExt As String
-        Dim strTitle1 As String
+        Dim strCmpName As String
+        Dim strRefExt As String
 
         Dim CheckFlg As Boolean = False
         '------------ヘッダ部分のグリッドサイズ変更禁止のイベントで項目欄と稼働領域の幅を均一化
@@ -715,7 +715,7 @@ Public Class Form6
                 Exit Sub
             End If
 
-            strTitle1 = Path.GetExtension(CType(DataGridView1.Item(2, e.RowIndex).Value, String))   '置換選択元パス
+            strRefExt = Path.GetExtension(CType(DataGridView1.Item(2, e.RowIndex).Value, String))   '置換選択元パス
             Dim intCount As Integer = 0
             Dim intForCnt As Integer = 0
             intCount = DataGridView1.RowCount
@@ -744,9 +744,9 @@ Public Class Form6
         Catch ex As Exception
 
         End Try
-        strExt = CType(DataGridView1.Item(0, e.RowIndex).Value, String)
-        strExt = strExt.TrimStart()
-        LogWrite(LogFile, "[ C L I C K ]        選択 ⇒    " & strExt)
+        strCmpName = CType(DataGridView1.Item(0, e.RowIndex).Value, String)
+        strCmpName = strCmpName.TrimStart()
+        LogWrite(LogFile, "[ C L I C K ]        選択 ⇒    " & strCmpName)
     End Sub
 #End Region
 
@@ -827,13 +827,13 @@ Public Class Form6
         ' Off while the column is swapped, so CellEnter does not start editing a column that is
         ' about to be removed.
         pDgvCellEnterFlg = False
-        Dim objCell As New DataGridViewComboBoxColumn
+        Dim objClm As New DataGridViewComboBoxColumn
         Dim strClmNam As String = "ReplaceConf"
         Dim strClmHdr As String = "置換先ｺﾝﾌｨｷﾞｭﾚｰｼｮﾝ"
         Dim strConfigs() As String = swApp.GetConfigurationNames(ReplacePath)
         If Not strConfigs Is Nothing Then
             For intCnt As Integer = 0 To UBound(strConfigs)
-                objCell.Items.Add(strConfigs(intCnt))
+                objClm.Items.Add(strConfigs(intCnt))
             Next
         Else
             MessageBox.Show("ｺﾝﾌｨｷﾞｭﾚｰｼｮﾝの取得に失敗しました。", Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -845,10 +845,10 @@ Public Class Form6
             ' every Cells(4) and Item(4, ...) access. The old column is removed before the new one
             ' gets the same name, so Remove finds the right one. Items belong to the column, so
             ' every row lists the configurations of the file browsed last.
-            .Columns.Insert(.Columns(strClmNam).Index, objCell)
+            .Columns.Insert(.Columns(strClmNam).Index, objClm)
             .Columns.Remove(strClmNam)
-            objCell.Name = strClmNam
-            objCell.HeaderText = strClmHdr
+            objClm.Name = strClmNam
+            objClm.HeaderText = strClmHdr
             .Rows(intSelectRowidx).Cells(4).Value = strSelectConf
         End With
         pDgvCellEnterFlg = True

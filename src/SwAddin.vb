@@ -160,7 +160,7 @@ Partial Public Class SwAddin
         'Setup callbacks
         iSwApp.SetAddinCallbackInfo(0, Me, addinID)
         iCmdMgr = iSwApp.GetCommandManager(Cookie)
-        SwEventPtr = CType(iSwApp, SldWorks)
+        SwEventPtr = iSwApp
         openDocs = New Hashtable
 
 
@@ -359,7 +359,7 @@ Partial Public Class SwAddin
         ' get the ID information stored in the registry
         Dim knownIDs As Object = Nothing
         hr = iCmdMgr.GetGroupDataFromRegistry(cmdGroupID, knownIDs)
-        Dim cmdID1() As Integer = {0}
+        Dim cmdID1() As Integer = {mainItemID1}
         ' if the IDs don't match, reset the commandGroup ID list
         If hr AndAlso Not CompareIDs(CType(knownIDs, Integer()), cmdID1) Then
             cmdGroupHasIcons = True
@@ -380,14 +380,14 @@ Partial Public Class SwAddin
         cmdGroup.LargeMainIcon = bmpPath + "\MainIconLarge.bmp"
         cmdGroup.SmallMainIcon = bmpPath + "\MainIconSmall.bmp"
 
-        Dim FlyBtn As Integer
+        Dim menuToolbarOption As Integer
 
 
         ' The flags are added so the single command appears both as a menu item and on the
         ' toolbar.
-        FlyBtn = (CType(swCommandItemType_e.swMenuItem, Integer) + CType(swCommandItemType_e.swToolbarItem, Integer))
+        menuToolbarOption = (CType(swCommandItemType_e.swMenuItem, Integer) + CType(swCommandItemType_e.swToolbarItem, Integer))
 
-        cmdIndex = cmdGroup.AddCommandItem2("図面構成部品置換", -1, "図面上で構成部品を置換します。", "図面構成部品置換", -1, "ReplaceModel", "ReplaceModelEnable", 0, FlyBtn)
+        cmdIndex = cmdGroup.AddCommandItem2("図面構成部品置換", -1, "図面上で構成部品を置換します。", "図面構成部品置換", -1, "ReplaceModel", "ReplaceModelEnable", mainItemID1, menuToolbarOption)
 
         cmdGroup.HasToolbar = True
         cmdGroup.HasMenu = True
@@ -402,7 +402,7 @@ Partial Public Class SwAddin
         Try
             iBmp.Dispose()
 
-            iCmdMgr.RemoveCommandGroup(0)
+            iCmdMgr.RemoveCommandGroup(mainCmdGroupID)
         Catch e As Exception
         End Try
     End Sub
